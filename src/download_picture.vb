@@ -107,9 +107,11 @@ Public Class download_picture
             Dim Path As String
 
 
+            If SQLDataSource <> "" Then ConnexionSql = New MySqlConnectionStringBuilder With {.Server = SQLDataSource, .Database = SQLInitialCatalog, .UserID = user_host, .Password = psw_host}.ConnectionString
             conn = New MySqlConnection(ConnexionSql)
             cmd = New MySqlCommand(queryString, conn)
             Path = Application.StartupPath & "\"
+            WebRequest.DefaultWebProxy.Credentials = New NetworkCredential(UserProxy.Text, PswProxy.Text, DomainProxy.Text)
 
             conn.Open()
 
