@@ -163,7 +163,7 @@ Public Class DownloadPictureTests
         WaitFor(Function() Not Big.IsBusy)
         Dim Length = OnDisk("big").Length
         Thread.Sleep(300)
-        Assert.InRange(OnDisk("big").Length, Length, Length)
+        Assert.Equal(Length, OnDisk("big").Length)
         Assert.InRange(Length, 1, 1999999)
         Assert.Equal("paused", Big.State)
     End Sub
