@@ -85,6 +85,7 @@ Public Class download_picture
 
     Sub Lecture(ByVal Etat As Boolean)
 
+        Dim conn As MySqlConnection = Nothing
         Try
             Dim queryString As String
 
@@ -102,7 +103,6 @@ Public Class download_picture
             End If
 
 
-            Dim conn As MySqlConnection
             Dim cmd As MySqlCommand
             Dim Path As String
 
@@ -142,6 +142,8 @@ Public Class download_picture
             conn.Close()
         Catch Ex As Exception
             Console.WriteLine(Ex.Message)
+        Finally
+            If conn IsNot Nothing Then conn.Close()
         End Try
     End Sub
 
@@ -281,7 +283,7 @@ Public Class download_picture
 
         Dim Url As Object
 
-        Url = ListBox1.Items(ListViewExtended1.SelectedItems(0).Index)
+        Url = ListViewExtended1.SelectedItems(0).Tag.Url
         ListViewExtended1.StartDownload(Url, path)
 
     End Sub

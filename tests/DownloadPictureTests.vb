@@ -191,15 +191,15 @@ Public Class DownloadPictureTests
 
     <Fact>
     Public Sub DoubleClick_DownloadsThatRowAgainFromTheStart()
-        Table("files/a /a 1 update", "files/b /b 1 update", "files/c /c 1 update")
+        Table("files/a /a 1 update", "files/b-c /b 1 update", "files/bb /c 1 update") ' the list sorts b-c after bb, the query before
         Start()
         WaitUntilDone()
-        File.WriteAllBytes(Path.Combine(Folder, "b"), New Byte(Server.Files("/b").Length - 1) {})
-        Form.ListViewExtended1.Items(1).Selected = True
+        File.WriteAllBytes(Path.Combine(Folder, "b-c"), New Byte(Server.Files("/b").Length - 1) {})
+        Form.ListViewExtended1.Items(2).Selected = True
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form.ListViewExtended1, {EventArgs.Empty})
         WaitUntilDone()
         Assert.Equal(3, Form.ListViewExtended1.Items.Count)
-        Assert.Equal(Server.Files("/b"), OnDisk("b"))
+        Assert.Equal(Server.Files("/b"), OnDisk("b-c"))
         Assert.Equal("/b 200", Server.Requests.Last())
     End Sub
 
