@@ -164,7 +164,7 @@ Public Class download_picture
     End Sub
 
     '#######################################Start download a selected#########################################################
-    Private Sub btnResume_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartDownload.Click
+    Private Sub btnStartDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartDownload.Click
 
         For i = ListViewExtended1.Items.Count - 1 To 0 Step -1
 
