@@ -274,17 +274,13 @@ Public Class download_picture
 
         Dim path = Application.StartupPath & "\"
 
-        Dim E333 As Object
-
-        E333 = ListViewExtended1.SelectedItems(0)
-        Dim Target As String = ResolveInFolder(path, CStr(E333.text))
+        Dim Target As String = ResolveInFolder(path, ListViewExtended1.SelectedItems(0).Text)
         If Target Is Nothing Then Exit Sub
-        path = Target
 
         Dim Url As Object
 
         Url = ListViewExtended1.SelectedItems(0).Tag.Url
-        ListViewExtended1.StartDownload(Url, path)
+        ListViewExtended1.StartDownload(Url, Target)
 
     End Sub
 
